@@ -1,0 +1,63 @@
+' A benefit family merge repoints the records it is sent to the id they are to take.
+Public Class MergeTests
+    Inherits ServiceTest
+
+    Private Function Merge(ParamArray changes() As MergeUtilityDataChange) As MergeUtilityEntity
+        Dim entity As New MergeUtilityEntity With {.SessionID = Session}
+        entity.MergeUtilityDataChangeList.AddRange(changes)
+        Return Service.MergebBenefitFamilyData(entity)
+    End Function
+
+    Private Shared Function Change(table As String, changeToId As Guid, ParamArray recordIds() As Guid) As MergeUtilityDataChange
+        Return New MergeUtilityDataChange With {.TableName = table, .ChangeToId = changeToId, .RecordId = recordIds.ToList()}
+    End Function
+
+    Private Shared Function Column(table As String, name As String, id As Guid) As Object
+        Return Rows("SELECT " & name & " FROM " & table & " WHERE ID = @ID", New SqlParameter("@ID", id)).Rows(0)(0)
+    End Function
+
+    <Fact>
+    Public Sub IncomeRecordsMoveToTheNewFamilyAndTheirAdjunctEligibilityGoes()
+        Dim oldFamily = Guid.NewGuid()
+        Dim newFamily = Guid.NewGuid()
+        Dim card = Guid.NewGuid()
+        Dim determinations = {Guid.NewGuid(), Guid.NewGuid()}
+        Dim otherDetermination = Guid.NewGuid()
+        Insert("ebtcard", "ID", card, "IncF_ID", oldFamily)
+        For Each determination In determinations.Append(otherDetermination)
+            Insert("IncomeDeterm", "ID", determination, "IncF_ID", oldFamily)
+            Insert("AdjunctEligibility", "ID", Guid.NewGuid(), "IncD_ID", determination)
+        Next
+
+        Merge(Change("ebtcard", newFamily, card), Change("IncomeDeterm", newFamily, determinations))
+
+        Assert.Equal(newFamily, Column("ebtcard", "IncF_ID", card))
+        Assert.All(determinations, Sub(id) Assert.Equal(newFamily, Column("IncomeDeterm", "IncF_ID", id)))
+        Assert.Equal(oldFamily, Column("IncomeDeterm", "IncF_ID", otherDetermination))
+        Assert.Equal(otherDetermination, Assert.Single(Rows("SELECT IncD_ID FROM AdjunctEligibility").Rows)(0))
+    End Sub
+
+    <Fact>
+    Public Sub ParticipantAndFamilyRecordsMoveAndOthersStay()
+        Dim oldId = Guid.NewGuid()
+        Dim newParticipant = Guid.NewGuid()
+        Dim newFamily = Guid.NewGuid()
+        Dim anthro = Guid.NewGuid()
+        Dim otherAnthro = Guid.NewGuid()
+        Dim residencies = {Guid.NewGuid(), Guid.NewGuid()}
+        Dim otherResidency = Guid.NewGuid()
+        Insert("Anthro", "ID", anthro, "Part_ID", oldId)
+        Insert("Anthro", "ID", otherAnthro, "Part_ID", oldId)
+        For Each residency In residencies.Append(otherResidency)
+            Insert("Residency", "ID", residency, "BFam_ID", oldId)
+        Next
+
+        Merge(Change("Anthro", newParticipant, anthro), Change("Residency", newFamily, residencies))
+
+        Assert.Equal(newParticipant, Column("Anthro", "Part_ID", anthro))
+        Assert.Equal(oldId, Column("Anthro", "Part_ID", otherAnthro))
+        Assert.All(residencies, Sub(id) Assert.Equal(newFamily, Column("Residency", "BFam_ID", id)))
+        Assert.Equal(oldId, Column("Residency", "BFam_ID", otherResidency))
+    End Sub
+
+End Class
