@@ -105,23 +105,26 @@ Namespace System.Data.SqlClient
             Dim wasClosed = connection.State = ConnectionState.Closed
             If wasClosed Then connection.Open()
             Dim count = 0
-            Using reader = selectCommand.CreateCommand().ExecuteReader()
-                For i = 0 To reader.FieldCount - 1
-                    If Not dataTable.Columns.Contains(reader.GetName(i)) Then
-                        dataTable.Columns.Add(reader.GetName(i), ClrType(reader.GetDataTypeName(i)))
-                    End If
-                Next
-                While reader.Read()
-                    Dim values(dataTable.Columns.Count - 1) As Object
+            Try
+                Using reader = selectCommand.CreateCommand().ExecuteReader()
                     For i = 0 To reader.FieldCount - 1
-                        Dim column = dataTable.Columns(reader.GetName(i))
-                        values(column.Ordinal) = ReadValue(reader, i, column.DataType)
+                        If Not dataTable.Columns.Contains(reader.GetName(i)) Then
+                            dataTable.Columns.Add(reader.GetName(i), ClrType(reader.GetDataTypeName(i)))
+                        End If
                     Next
-                    dataTable.LoadDataRow(values, True)
-                    count += 1
-                End While
-            End Using
-            If wasClosed Then connection.Close()
+                    While reader.Read()
+                        Dim values(dataTable.Columns.Count - 1) As Object
+                        For i = 0 To reader.FieldCount - 1
+                            Dim column = dataTable.Columns(reader.GetName(i))
+                            values(column.Ordinal) = ReadValue(reader, i, column.DataType)
+                        Next
+                        dataTable.LoadDataRow(values, True)
+                        count += 1
+                    End While
+                End Using
+            Finally
+                If wasClosed Then connection.Close()
+            End Try
             Return count
         End Function
 
