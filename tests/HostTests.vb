@@ -3,13 +3,14 @@ Public Class HostTests
     Inherits ServiceTest
 
     Private Function Client(app As Microsoft.AspNetCore.Builder.WebApplication) As ISystemAdminClinicServicesService
-        app.StartAsync().Wait()
         Dim address As New EndpointAddress(app.Urls.First() & "/SystemAdminClinicServicesService.svc")
         Return New ChannelFactory(Of ISystemAdminClinicServicesService)(New BasicHttpBinding(), address).CreateChannel()
     End Function
 
     Private Function StartHost() As Microsoft.AspNetCore.Builder.WebApplication
-        Return Program.CreateApp({"--Urls=http://127.0.0.1:0", "--ConnectionStrings:Wic=" & DataUtility.WicConnectionString})
+        Dim app = Program.CreateApp({"--Urls=http://127.0.0.1:0", "--ConnectionStrings:Wic=" & DataUtility.WicConnectionString})
+        app.StartAsync().Wait()
+        Return app
     End Function
 
     <Fact>

@@ -24,8 +24,4 @@ Public MustInherit Class ServiceTest
         Return DataUtility.Fill(New DataTable(), sqlText, parameters)
     End Function
 
-    Protected Shared Function Ids(items As IEnumerable) As Guid()
-        Return items.Cast(Of ServiceBusinessObject)().Select(Function(item) item.ID).OrderBy(Function(id) id).ToArray()
-    End Function
-
 End Class

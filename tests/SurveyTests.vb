@@ -27,7 +27,7 @@ Public Class SurveyTests
         Insert("Survey", "ID", beta, "TitleDc", "Beta", "FFClinicID", 2, "FFLocalAgencyID", 20, "BeginDt", #2/1/2026 9:00AM#, "EndDt", #2/20/2026 5:00PM#)
         Insert("Survey", "ID", undated, "TitleDc", "Gamma", "FFClinicID", 1, "FFLocalAgencyID", 20)
         Dim search = Function(name As String, clinic As Integer?, agency As Short?, startDate As Date?, endDate As Date?)
-                         Return Ids(Service.GetSurveySearch(Session, name, clinic, agency, startDate, endDate).SurveySearchResultList)
+                         Return Sorted(Service.GetSurveySearch(Session, name, clinic, agency, startDate, endDate).SurveySearchResultList.Select(Function(survey) survey.ID).ToArray())
                      End Function
 
         Assert.Equal(Sorted(alpha), search("Alpha", Nothing, Nothing, Nothing, Nothing))
