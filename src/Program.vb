@@ -18,10 +18,7 @@ Public Module Program
 
     ' Runs schema.sql on the database of DataUtility.WicConnectionString.
     Public Sub CreateTables()
-        Dim connection As New SqlClient.SqlConnection(DataUtility.WicConnectionString)
-        connection.Open()
-        Call New SqlClient.SqlCommand(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "schema.sql")), connection).ExecuteNonQuery()
-        connection.Close()
+        DataUtility.Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "schema.sql")))
     End Sub
 
 End Module
