@@ -40,6 +40,7 @@ Namespace System.Data.SqlClient
 
         Private Shared ReadOnly GuidLiteral As New Regex("'[0-9A-F]{8}(-[0-9A-F]{4}){3}-[0-9A-F]{12}'", RegexOptions.IgnoreCase)
         Private Shared ReadOnly StatementStart As New Regex("\G(update|delete|insert|exec)\b", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly DayOfColumn As New Regex("convert\s*\(\s*datetime\s*,\s*convert\s*\(\s*varchar\s*\(\s*10\s*\)\s*,\s*([\w.]+)\s*,\s*101\s*\)\s*\)", RegexOptions.IgnoreCase)
 
         Private ReadOnly commandText As String
         Friend ReadOnly Connection As SqlConnection
@@ -66,11 +67,13 @@ Namespace System.Data.SqlClient
             Return command
         End Function
 
-        ' SQL Server takes a batch whose statements follow one another without ';', and compares GUIDs whatever their
-        ' letter case: each statement that begins outside quotes and brackets gets its ';', and GUID literals are
-        ' lowercased like the stored GUIDs.
+        ' SQL Server takes a batch whose statements follow one another without ';', compares GUIDs whatever their
+        ' letter case, and gives a DATETIME's day by CONVERT to varchar with style 101 and back: each statement that
+        ' begins outside quotes and brackets gets its ';', GUID literals are lowercased like the stored GUIDs, and
+        ' that CONVERT of a column becomes SQLite's date(column).
         Private Shared Function Batch(text As String) As String
             text = GuidLiteral.Replace(text, Function(literal) literal.Value.ToLowerInvariant())
+            text = DayOfColumn.Replace(text, "date($1)")
             Dim result As New Text.StringBuilder()
             Dim depth = 0
             Dim quoted = False

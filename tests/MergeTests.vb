@@ -60,4 +60,34 @@ Public Class MergeTests
         Assert.Equal(oldId, Column("Residency", "BFam_ID", otherResidency))
     End Sub
 
+    <Fact>
+    Public Sub ApplicationsMoveWithTheSnapshotsOfTheirCertificationStartDays()
+        Dim oldMember = Guid.NewGuid()
+        Dim newMember = Guid.NewGuid()
+        Dim oldParticipant = Guid.NewGuid()
+        Dim newParticipants = {Guid.NewGuid(), Guid.NewGuid()}
+        Dim applications = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
+        Dim startDays = {#2026-04-02 10:30#, #2026-05-01 08:00#, #2026-06-01 09:00#}
+        Insert("FamilyMember", "ID", oldMember)
+        Insert("Participant", "ID", oldParticipant, "FMem_ID", oldMember)
+        Insert("Participant", "ID", newParticipants(0), "FMem_ID", newMember)
+        Insert("Participant", "ID", newParticipants(1), "FMem_ID", newMember)
+        Dim sameDaySnapshots As New List(Of Guid)
+        Dim nextDaySnapshots As New List(Of Guid)
+        For i = 0 To 2
+            Insert("Application", "ID", applications(i), "Part_ID", oldParticipant)
+            Insert("Certification", "ID", Guid.NewGuid(), "App_ID", applications(i), "CertificationStartDt", startDays(i))
+            sameDaySnapshots.Add(Guid.NewGuid())
+            Insert("CertificationSnapshot", "ID", sameDaySnapshots(i), "FMem_ID", oldMember, "CertificationStartDt", startDays(i).Date.AddHours(15))
+            nextDaySnapshots.Add(Guid.NewGuid())
+            Insert("CertificationSnapshot", "ID", nextDaySnapshots(i), "FMem_ID", oldMember, "CertificationStartDt", startDays(i).Date.AddDays(1))
+        Next
+
+        Merge(Change("Application", newParticipants(0), applications(0)), Change("Application", newParticipants(1), applications(1), applications(2)))
+
+        Assert.Equal({newParticipants(0), newParticipants(1), newParticipants(1)}, applications.Select(Function(id) CType(Column("Application", "Part_ID", id), Guid)))
+        Assert.All(sameDaySnapshots, Sub(id) Assert.Equal(newMember, Column("CertificationSnapshot", "FMem_ID", id)))
+        Assert.All(nextDaySnapshots, Sub(id) Assert.Equal(oldMember, Column("CertificationSnapshot", "FMem_ID", id)))
+    End Sub
+
 End Class
