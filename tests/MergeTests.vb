@@ -72,14 +72,12 @@ Public Class MergeTests
         Insert("Participant", "ID", oldParticipant, "FMem_ID", oldMember)
         Insert("Participant", "ID", newParticipants(0), "FMem_ID", newMember)
         Insert("Participant", "ID", newParticipants(1), "FMem_ID", newMember)
-        Dim sameDaySnapshots As New List(Of Guid)
-        Dim nextDaySnapshots As New List(Of Guid)
+        Dim sameDaySnapshots = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
+        Dim nextDaySnapshots = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
         For i = 0 To 2
             Insert("Application", "ID", applications(i), "Part_ID", oldParticipant)
             Insert("Certification", "ID", Guid.NewGuid(), "App_ID", applications(i), "CertificationStartDt", startDays(i))
-            sameDaySnapshots.Add(Guid.NewGuid())
             Insert("CertificationSnapshot", "ID", sameDaySnapshots(i), "FMem_ID", oldMember, "CertificationStartDt", startDays(i).Date.AddHours(15))
-            nextDaySnapshots.Add(Guid.NewGuid())
             Insert("CertificationSnapshot", "ID", nextDaySnapshots(i), "FMem_ID", oldMember, "CertificationStartDt", startDays(i).Date.AddDays(1))
         Next
 
