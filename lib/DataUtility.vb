@@ -19,8 +19,8 @@ Namespace TALMEBEX.Services.ServiceUtility
                     New SqlParameter("@count", count), New SqlParameter("@ID", clnId))
         End Sub
 
-        Public Sub MergeBenefitFamilyData(cmdText As String)
-            Execute(cmdText)
+        Public Sub MergeBenefitFamilyData(cmdText As String, ParamArray parameters() As SqlParameter)
+            Execute(cmdText, parameters)
         End Sub
 
         Public Shared Function Execute(sqlText As String, ParamArray parameters() As SqlParameter) As Integer

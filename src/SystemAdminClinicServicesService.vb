@@ -1297,7 +1297,7 @@ Public Class SystemAdminClinicServicesService
             Dim objectConvertor = New ProgramParticipationConvertor()
             objectConvertor.LoadCollectionIntoDataset(dataSet, entity)
             dataSet.SaveProgramParticipationDataset()
-            dataSet.SaveProgramParticipationDataset()
+            dataSet.FillProgramParticipationDataset()
             entity = objectConvertor.LoadDatasetIntoCollection(dataSet)
 
             dataSet.Clear()
@@ -2095,8 +2095,11 @@ Public Class SystemAdminClinicServicesService
         param.Value = stateFIEntity.InsertDt
         command.Parameters.Add(param)
         sqlConnection.Open()
-        command.ExecuteNonQuery()
-        sqlConnection.Close()
+        Try
+            command.ExecuteNonQuery()
+        Finally
+            sqlConnection.Close()
+        End Try
     End Sub
 
     Private Sub AddStateFIContents(ByVal stateFIContents As SFIContents, ByVal connectionString As String)
@@ -2129,8 +2132,11 @@ Public Class SystemAdminClinicServicesService
         param.Value = stateFIContents.InsertDt
         command.Parameters.Add(param)
         sqlConnection.Open()
-        command.ExecuteNonQuery()
-        sqlConnection.Close()
+        Try
+            command.ExecuteNonQuery()
+        Finally
+            sqlConnection.Close()
+        End Try
     End Sub
 
     Private Sub UpdateStateRxInformation(ByVal entity As EmergencyPrepDataSetEntity, ByVal connectionString As String)
@@ -2227,8 +2233,11 @@ Public Class SystemAdminClinicServicesService
         param.Value = stateRxEntity.InsertDt
         command.Parameters.Add(param)
         sqlConnection.Open()
-        command.ExecuteNonQuery()
-        sqlConnection.Close()
+        Try
+            command.ExecuteNonQuery()
+        Finally
+            sqlConnection.Close()
+        End Try
     End Sub
 
     Private Sub AddStateRxContents(ByVal stateRxContents As SRxContents, ByVal connectionString As String)
@@ -2261,8 +2270,11 @@ Public Class SystemAdminClinicServicesService
         param.Value = stateRxContents.InsertDt
         command.Parameters.Add(param)
         sqlConnection.Open()
-        command.ExecuteNonQuery()
-        sqlConnection.Close()
+        Try
+            command.ExecuteNonQuery()
+        Finally
+            sqlConnection.Close()
+        End Try
     End Sub
 
     Private Sub UpdateFIs(ByVal entity As EmergencyPrepDataSetEntity, ByVal oldSFiId As Guid, ByVal newSFiId As Guid)
@@ -2573,6 +2585,29 @@ Public Class SystemAdminClinicServicesService
         Return inStr
     End Function
 
+    ' A set clause is a list of column = value, where a value is a quoted text, a number or null: each value is
+    ' added to parameters and the clause names it by its parameter.
+    Private Function MakeSetClause(ByVal setClause As String, ByVal parameters As List(Of SqlClient.SqlParameter)) As String
+        Dim assignment As String = "(?<column>\w+)\s*=\s*(?<value>N?'(?:[^']|'')*'|-?\d+(?:\.\d+)?|null)"
+        Dim clause As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(setClause, "^\s*set\s+" & assignment & "(?:\s*,\s*" & assignment & ")*\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If Not clause.Success Then
+            Throw New Exception("Set clause is not a list of column = value")
+        End If
+        Dim setStr As String = "set "
+        For i As Integer = 0 To clause.Groups("column").Captures.Count - 1
+            Dim text As String = clause.Groups("value").Captures(i).Value
+            Dim param As New SqlClient.SqlParameter("@set" & parameters.Count, DBNull.Value)
+            If text.EndsWith("'") Then
+                param.Value = text.Substring(text.IndexOf("'"c) + 1, text.Length - text.IndexOf("'"c) - 2).Replace("''", "'")
+            ElseIf Not text.ToLower() = "null" Then
+                param.Value = Decimal.Parse(text, Globalization.CultureInfo.InvariantCulture)
+            End If
+            setStr = setStr & If(i = 0, "", ", ") & clause.Groups("column").Captures(i).Value & " = " & param.ParameterName
+            parameters.Add(param)
+        Next
+        Return setStr
+    End Function
+
     Public Function MergebBenefitFamilyData(ByVal entity As MergeUtilityEntity) As MergeUtilityEntity Implements ISystemAdminClinicServicesService.MergebBenefitFamilyData
         Dim intErrorTrackingNo As Integer = 0
         Dim isValidSessionID As Boolean = False
@@ -2591,6 +2626,7 @@ Public Class SystemAdminClinicServicesService
             ' Call business service
 
             Dim cmdText As String = String.Empty
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
 
             For Each dataChange As MergeUtilityDataChange In entity.MergeUtilityDataChangeList
@@ -2604,10 +2640,10 @@ Public Class SystemAdminClinicServicesService
                         End If
                     Case "IncomeFamily".ToLower()
                         If dataChange.RecordId.Count = 1 Then
-                            cmdText = cmdText & "update incomefamily " & dataChange.SetClause & " where id = '" & dataChange.RecordId.Item(0).ToString() & "'" & vbCrLf & vbCrLf
+                            cmdText = cmdText & "update incomefamily " & MakeSetClause(dataChange.SetClause, parameters) & " where id = '" & dataChange.RecordId.Item(0).ToString() & "'" & vbCrLf & vbCrLf
                         Else
                             Dim inStr As String = MakeInStr(dataChange.RecordId)
-                            cmdText = cmdText & "update incomefamily " & dataChange.SetClause & " where id in " & inStr
+                            cmdText = cmdText & "update incomefamily " & MakeSetClause(dataChange.SetClause, parameters) & " where id in " & inStr
                         End If
                     Case "IncomeDeterm".ToLower()
                         If dataChange.RecordId.Count = 1 Then
@@ -2900,7 +2936,7 @@ Public Class SystemAdminClinicServicesService
 
 
             Dim dataSet As New DataUtility()
-            dataSet.MergeBenefitFamilyData(cmdText)
+            dataSet.MergeBenefitFamilyData(cmdText, parameters.ToArray())
 
 
         Catch ex As Exception

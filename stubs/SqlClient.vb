@@ -55,13 +55,14 @@ Namespace System.Data.SqlClient
             Return CreateCommand().ExecuteNonQuery()
         End Function
 
-        ' Parameter names match whatever their case, as SQL Server's do; GUIDs are bound as lowercase text.
+        ' Parameter names match whatever their case, as SQL Server's do; GUIDs, and texts that are GUIDs, are bound as lowercase text.
         Friend Function CreateCommand() As SqliteCommand
             Dim command = Connection.Connection.CreateCommand()
             command.CommandText = Batch(commandText)
             For Each parameter In Parameters
                 Dim written = Regex.Match(command.CommandText, Regex.Escape(parameter.ParameterName) & "\b", RegexOptions.IgnoreCase)
                 Dim value = If(TypeOf parameter.Value Is Guid, parameter.Value.ToString(), If(parameter.Value, DBNull.Value))
+                If TypeOf value Is String AndAlso Guid.TryParseExact(value, "D", Nothing) Then value = value.ToLowerInvariant()
                 command.Parameters.AddWithValue(If(written.Success, written.Value, parameter.ParameterName), value)
             Next
             Return command

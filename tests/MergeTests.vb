@@ -23,18 +23,25 @@ Public Class MergeTests
         Dim card = Guid.NewGuid()
         Dim determinations = {Guid.NewGuid(), Guid.NewGuid()}
         Dim otherDetermination = Guid.NewGuid()
+        Dim incomeFamilies = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
         Insert("ebtcard", "ID", card, "IncF_ID", oldFamily)
+        For Each incomeFamily In incomeFamilies
+            Insert("IncomeFamily", "ID", incomeFamily, "BFam_ID", oldFamily)
+        Next
         For Each determination In determinations.Append(otherDetermination)
             Insert("IncomeDeterm", "ID", determination, "IncF_ID", oldFamily)
             Insert("AdjunctEligibility", "ID", Guid.NewGuid(), "IncD_ID", determination)
         Next
 
-        Merge(Change("ebtcard", newFamily, card), Change("IncomeDeterm", newFamily, determinations))
+        Dim setClause = Change("IncomeFamily", Guid.Empty, incomeFamilies(0), incomeFamilies(1))
+        setClause.SetClause = "set BFam_ID = '" & newFamily.ToString().ToUpper() & "'"
+        Merge(Change("ebtcard", newFamily, card), Change("IncomeDeterm", newFamily, determinations), setClause)
 
         Assert.Equal(newFamily, Column("ebtcard", "IncF_ID", card))
         Assert.All(determinations, Sub(id) Assert.Equal(newFamily, Column("IncomeDeterm", "IncF_ID", id)))
         Assert.Equal(oldFamily, Column("IncomeDeterm", "IncF_ID", otherDetermination))
         Assert.Equal(otherDetermination, Assert.Single(Rows("SELECT IncD_ID FROM AdjunctEligibility").Rows)(0))
+        Assert.Equal(incomeFamilies.Take(2), Rows("SELECT ID FROM IncomeFamily WHERE BFam_ID = @BFam_ID", New SqlParameter("@BFam_ID", newFamily)).Rows.Cast(Of DataRow)().Select(Function(row) CType(row(0), Guid)))
     End Sub
 
     <Fact>
