@@ -192,12 +192,12 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveNETopicPamphlets(entity As NETopicPamphletsDatasetEntity) As NETopicPamphletsDatasetEntity Implements ISystemAdminClinicServicesService.SaveNETopicPamphlets
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -214,7 +214,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -364,12 +364,12 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveNutritionEducationSubTopics(entity As NutritionEducationSubTopicDatasetEntity) As NutritionEducationSubTopicDatasetEntity Implements ISystemAdminClinicServicesService.SaveNutritionEducationSubTopics
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -386,7 +386,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -903,13 +903,13 @@ Public Class SystemAdminClinicServicesService
 
     Public Function SaveBFPCDocumentation(entity As BFPCDocumentationDatasetEntity) As BFPCDocumentationDatasetEntity Implements ISystemAdminClinicServicesService.SaveBFPCDocumentation
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -927,7 +927,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -951,13 +951,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveBFPCSetup(entity As BFPCSetupDatasetEntity) As BFPCSetupDatasetEntity Implements ISystemAdminClinicServicesService.SaveBFPCSetup
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -975,7 +975,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -999,13 +999,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveClinicEducator(entity As ClinicEducatorDatasetEntity) As ClinicEducatorDatasetEntity Implements ISystemAdminClinicServicesService.SaveClinicEducator
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1023,7 +1023,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1047,13 +1047,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveClinicStaffingProfiles(entity As ClinicStaffingProfileDatasetEntity) As ClinicStaffingProfileDatasetEntity Implements ISystemAdminClinicServicesService.SaveClinicStaffingProfiles
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1071,7 +1071,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1095,13 +1095,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveIncomeGuidelines(entity As IncomeGuidelinesDatasetEntity) As IncomeGuidelinesDatasetEntity Implements ISystemAdminClinicServicesService.SaveIncomeGuidelines
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1119,7 +1119,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1143,13 +1143,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveNutritionEducationTitles(entity As NutritionEducationTitlesDatasetEntity) As NutritionEducationTitlesDatasetEntity Implements ISystemAdminClinicServicesService.SaveNutritionEducationTitles
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1167,7 +1167,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1191,13 +1191,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveNutritionEducationTopics(entity As NutritionEdTopicsDatasetEntity) As NutritionEdTopicsDatasetEntity Implements ISystemAdminClinicServicesService.SaveNutritionEducationTopics
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1215,7 +1215,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1239,13 +1239,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveOrganization(entity As OrganizationDatasetEntity) As OrganizationDatasetEntity Implements ISystemAdminClinicServicesService.SaveOrganization
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1263,7 +1263,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1281,12 +1281,12 @@ Public Class SystemAdminClinicServicesService
 
     Public Function SaveProgramParticipation(entity As ProgramParticipationDatasetEntity) As ProgramParticipationDatasetEntity Implements ISystemAdminClinicServicesService.SaveProgramParticipation
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1304,7 +1304,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1328,12 +1328,12 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveRisk(entity As RiskDatasetEntity) As RiskDatasetEntity Implements ISystemAdminClinicServicesService.SaveRisk
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1351,7 +1351,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1375,13 +1375,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveSignaturepad(entity As SignaturePadDatasetEntity) As SignaturePadDatasetEntity Implements ISystemAdminClinicServicesService.SaveSignaturepad
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1399,7 +1399,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1419,13 +1419,13 @@ Public Class SystemAdminClinicServicesService
 
     Public Function SaveSurvey(id As Guid, entity As SurveyDatasetEntity) As SurveyDatasetEntity Implements ISystemAdminClinicServicesService.SaveSurvey
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1442,7 +1442,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1470,13 +1470,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveWaitList(entity As WaitlistDatasetEntity) As WaitlistDatasetEntity Implements ISystemAdminClinicServicesService.SaveWaitList
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1494,7 +1494,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1543,13 +1543,13 @@ Public Class SystemAdminClinicServicesService
 
     Public Function SaveInterviewStarters(entity As InterviewStartersDatasetEntity) As InterviewStartersDatasetEntity Implements ISystemAdminClinicServicesService.SaveInterviewStarters
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1567,7 +1567,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1848,13 +1848,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveFMGrowingSeason(entity As FMGrowingSeasonDatasetEntity, stateAbbreviation As String) As FMGrowingSeasonDatasetEntity Implements ISystemAdminClinicServicesService.SaveFMGrowingSeason
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1872,7 +1872,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -1923,7 +1923,7 @@ Public Class SystemAdminClinicServicesService
 
     Public Function SaveEmergencyPrep(entity As EmergencyPrepDataSetEntity) As EmergencyPrepDataSetEntity Implements ISystemAdminClinicServicesService.SaveEmergencyPrep
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Dim dataSet As New EmergencyPrepDataSet
         Dim dataConvertor As New EmergencyPrepConvertor()
         Dim count As Integer = 0
@@ -1932,7 +1932,7 @@ Public Class SystemAdminClinicServicesService
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -1965,7 +1965,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
             dataConvertor = Nothing
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -2419,13 +2419,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function GetSignaturePadPrompts(sessionId As Guid) As SignaturePadPromptReadonlyDatasetEntity Implements ISystemAdminClinicServicesService.GetSignaturePadPrompts
         Dim entity As New SignaturePadPromptReadonlyDatasetEntity
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(sessionId) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -2439,7 +2439,7 @@ Public Class SystemAdminClinicServicesService
 
         Catch ex As Exception
             Dim intErrorTrackingNo As Integer = 0
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 intErrorTrackingNo = (New ErrorLoggingService).SaveErrorLog(ex, sessionId, "WCF Services - GetSignaturePadPrompts")
             End If
             Dim errorBO As New TALMEBEXServiceException(intErrorTrackingNo, ex.Message, ex.StackTrace, ex.Source, ex.InnerException)
@@ -2456,13 +2456,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function GetCardReaderTexts(sessionId As Guid) As CardReaderTextDatasetEntity Implements ISystemAdminClinicServicesService.GetCardReaderTexts
         Dim entity As New CardReaderTextDatasetEntity
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(sessionId) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -2476,7 +2476,7 @@ Public Class SystemAdminClinicServicesService
 
         Catch ex As Exception
             Dim intErrorTrackingNo As Integer = 0
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 intErrorTrackingNo = (New ErrorLoggingService).SaveErrorLog(ex, sessionId, "WCF Services - GetCardReaderTexts")
             End If
             Dim errorBO As New TALMEBEXServiceException(intErrorTrackingNo, ex.Message, ex.StackTrace, ex.Source, ex.InnerException)
@@ -2493,13 +2493,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function SaveCardReaderTexts(entity As CardReaderTextDatasetEntity) As CardReaderTextDatasetEntity Implements ISystemAdminClinicServicesService.SaveCardReaderTexts
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -2517,7 +2517,7 @@ Public Class SystemAdminClinicServicesService
             dataSet = Nothing
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
@@ -2541,13 +2541,13 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function GetCardReaderTextsReadOnly(sessionId As Guid) As CardReaderTextReadOnlyDatasetEntity Implements ISystemAdminClinicServicesService.GetCardReaderTextsReadOnly
         Dim entity As New CardReaderTextReadOnlyDatasetEntity
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
         Try
 
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(sessionId) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -2561,7 +2561,7 @@ Public Class SystemAdminClinicServicesService
 
         Catch ex As Exception
             Dim intErrorTrackingNo As Integer = 0
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 intErrorTrackingNo = (New ErrorLoggingService).SaveErrorLog(ex, sessionId, "WCF Services - GetCardReaderTextsReadOnly")
             End If
             Dim errorBO As New TALMEBEXServiceException(intErrorTrackingNo, ex.Message, ex.StackTrace, ex.Source, ex.InnerException)
@@ -2610,7 +2610,7 @@ Public Class SystemAdminClinicServicesService
 
     Public Function MergebBenefitFamilyData(ByVal entity As MergeUtilityEntity) As MergeUtilityEntity Implements ISystemAdminClinicServicesService.MergebBenefitFamilyData
         Dim intErrorTrackingNo As Integer = 0
-        Dim isValidSessionID As Boolean = False
+        Dim isInvalidSessionID As Boolean = False
 
 
         Try
@@ -2618,7 +2618,7 @@ Public Class SystemAdminClinicServicesService
             ' Check the active session
             Using svcActiveSession As New ActiveSessionService.Services.ActiveSessionService
                 If Not svcActiveSession.IsSessionExist(entity.SessionID) Then
-                    isValidSessionID = True
+                    isInvalidSessionID = True
                     Throw New Exception("Session does not exist")
                 End If
             End Using
@@ -2940,7 +2940,7 @@ Public Class SystemAdminClinicServicesService
 
 
         Catch ex As Exception
-            If Not isValidSessionID Then
+            If Not isInvalidSessionID Then
                 Dim errorLogService As New ErrorLoggingService
                 ' compress entity
                 Dim compressedEntity As Byte() = Nothing
