@@ -1902,7 +1902,7 @@ Public Class SystemAdminClinicServicesService
                 staffPersonId = svcActiveSession.GetStaffPersonId(sessionId)
             End Using
 
-            Dim dataSet As New DataUtility()
+            Dim utility As New DataUtility()
             Dim columnName As String = String.Empty
             Select Case idType.Trim()
                 Case "FAM"
@@ -1911,7 +1911,7 @@ Public Class SystemAdminClinicServicesService
                     columnName = "AssignedFFMemberIDs"
             End Select
 
-            GetClinicRosterIds = dataSet.SaveClinicRoster(columnName, count, ClnID, staffPersonId)
+            GetClinicRosterIds = utility.SaveClinicRoster(columnName, count, ClnID, staffPersonId)
 
         Catch ex As Exception
             Dim intErrorTrackingNo As Integer = (New ErrorLoggingService).SaveErrorLog(ex, sessionId, "WCF Services - GetClinicRosterIds")
@@ -2935,8 +2935,8 @@ Public Class SystemAdminClinicServicesService
             Next
 
 
-            Dim dataSet As New DataUtility()
-            dataSet.MergeBenefitFamilyData(cmdText, parameters.ToArray())
+            Dim utility As New DataUtility()
+            utility.MergeBenefitFamilyData(cmdText, parameters.ToArray())
 
 
         Catch ex As Exception
