@@ -99,33 +99,33 @@ Public Class SystemAdminClinicServicesService
                 filteredSurveys = entity.SurveySearchResultList.FindInTheList(findSearch)
             Else
                 filteredSurveys = New ServiceList(Of SurveySearchResult)
-                For Each snapshot As SurveySearchResult In entity.SurveySearchResultList
-                    filteredSurveys.Add(snapshot)
+                For Each survey As SurveySearchResult In entity.SurveySearchResultList
+                    filteredSurveys.Add(survey)
                 Next
             End If
 
             entity.SurveySearchResultList.Clear()
-            For Each snapshot As SurveySearchResult In filteredSurveys
+            For Each survey As SurveySearchResult In filteredSurveys
                 Dim includeRecord As Boolean = True
                 If startDate.HasValue AndAlso endDate.HasValue Then
-                    If snapshot.BeginDt.HasValue AndAlso snapshot.EndDt.HasValue Then
-                        If Not (snapshot.BeginDt.Value.Date >= startDate.Value.Date AndAlso snapshot.EndDt.Value.Date <= endDate.Value.Date) Then
+                    If survey.BeginDt.HasValue AndAlso survey.EndDt.HasValue Then
+                        If Not (survey.BeginDt.Value.Date >= startDate.Value.Date AndAlso survey.EndDt.Value.Date <= endDate.Value.Date) Then
                             includeRecord = False
                         End If
                     Else
                         includeRecord = False
                     End If
                 ElseIf startDate.HasValue Then
-                    If snapshot.BeginDt.HasValue Then
-                        If snapshot.BeginDt.Value.Date <> startDate.Value.Date Then
+                    If survey.BeginDt.HasValue Then
+                        If survey.BeginDt.Value.Date <> startDate.Value.Date Then
                             includeRecord = False
                         End If
                     Else
                         includeRecord = False
                     End If
                 ElseIf endDate.HasValue Then
-                    If snapshot.EndDt.HasValue Then
-                        If snapshot.EndDt.Value.Date <> endDate.Value.Date Then
+                    If survey.EndDt.HasValue Then
+                        If survey.EndDt.Value.Date <> endDate.Value.Date Then
                             includeRecord = False
                         End If
                     Else
@@ -133,7 +133,7 @@ Public Class SystemAdminClinicServicesService
                     End If
                 End If
                 If includeRecord Then
-                    entity.SurveySearchResultList.Add(snapshot)
+                    entity.SurveySearchResultList.Add(survey)
                 End If
             Next
             dataSet.Clear()
