@@ -594,7 +594,6 @@ Public Class SystemAdminClinicServicesService
     ''' <remarks></remarks>
     Public Function GetNutritionEducationTitles(ByVal sessionId As Guid) As NutritionEducationTitlesDatasetEntity Implements ISystemAdminClinicServicesService.GetNutritionEducationTitles
         Dim entity As New NutritionEducationTitlesDatasetEntity
-        Dim errorLog As New ErrorLoggingService
         Try
 
             ' Check the active session
